@@ -159,7 +159,9 @@ FindLastBracket:
                             number = "E-" & number
                             i2 -= 2
                         End If
-                        If Not (expression(i2) <> "+" And expression(i2) <> "-" And expression(i2) <> "*" And expression(i2) <> "/") Then Exit For
+                        ' A "-" at the start or after another operator is this operand's sign and is taken
+                        ' with it.
+                        If Not (expression(i2) <> "+" And expression(i2) <> "-" And expression(i2) <> "*" And expression(i2) <> "/") AndAlso Not (expression(i2) = "-" AndAlso (i2 = 0 OrElse Not Char.IsNumber(expression(i2 - 1)))) Then Exit For
                         number = expression(i2) & number
                     Next i2
                     lastDegIndex = i2
@@ -195,7 +197,7 @@ FindLastBracket:
                             number = "E-" & number
                             i2 -= 2
                         End If
-                        If Not (expression(i2) <> "+" And expression(i2) <> "-" And expression(i2) <> "*" And expression(i2) <> "/") Then Exit For
+                        If Not (expression(i2) <> "+" And expression(i2) <> "-" And expression(i2) <> "*" And expression(i2) <> "/") AndAlso Not (expression(i2) = "-" AndAlso (i2 = 0 OrElse Not Char.IsNumber(expression(i2 - 1)))) Then Exit For
                         number = expression(i2) & number
                     Next i2
                     lastDegIndex = i2
