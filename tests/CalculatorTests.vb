@@ -2,22 +2,25 @@ Imports Xunit
 
 ' One class, so that no two tests run at once: they share Common's variables and the boxes.
 Public Class CalculatorTests
-    ' Common.vb's default instance Main is made for each thread, so each test takes it here.
+    Implements IDisposable
+
+    ' Common.vb's default instance Main is made for each thread, so each test takes it here, and
+    ' disposes of it so that the next test starts with a new window.
     Private ReadOnly window As Main = Global.Calculator.My.MyProject.Forms.Main
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        window.Dispose()
+    End Sub
 
     <Fact>
     Public Sub TheWindowShowsTheResultOfItsExpression()
         constantStatus(0) = 2
         window.Show()
-        Try
-            Assert.True(window.TopMost)
-            Assert.Equal(1, constantStatus(0))
-            window.ExpressionTextBox.Text = "2(3+4)"
-            Assert.Empty(Answer(AddressOf window.EqualButton.PerformClick))
-            Assert.Equal("14", window.ResultLabel.Text)
-        Finally
-            window.Close()
-        End Try
+        Assert.True(window.TopMost)
+        Assert.Equal(1, constantStatus(0))
+        window.ExpressionTextBox.Text = "2(3+4)/4"
+        Assert.Empty(Answer(AddressOf window.EqualButton.PerformClick))
+        Assert.Equal("7/2", window.ResultLabel.Text)
     End Sub
 
     <Fact>
