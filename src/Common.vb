@@ -43,10 +43,11 @@ Module Common
                     i += 19
                 End If
             End If
-            If Char.IsNumber(expression(i)) Then
+            If Char.IsNumber(expression(i)) OrElse expression(i) >= "A" AndAlso expression(i) <= "Z" AndAlso expression(i) <> "E" OrElse expression(i) = ")" Then
                 If i < expression.Length - 1 Then
-                    ' AndAlso binds tighter than OrElse: a "*" goes after a digit followed by "("
-                    ' or by a letter other than "E", so "2A" becomes "2*A".
+                    ' AndAlso binds tighter than OrElse: a "*" goes after a digit, variable or ")"
+                    ' followed by "(" or by a letter other than "E", so "2A" becomes "2*A", "AB" "A*B"
+                    ' and ")(" ")*(".
                     If Char.IsLetter(expression(i + 1)) AndAlso expression(i + 1) <> "E" OrElse expression(i + 1) = "(" Then
                         expression = expression.Insert(i + 1, "*")
                         i += 1
@@ -89,7 +90,8 @@ Module Common
                                     End If
                                 End If
                             Next
-                            i = -1
+                            ' Without its ")" the call stays as text, and the scan moves on.
+                            If leftBracketNumber = 0 Then i = -1
                             Exit For
                         End If
                     Next i2
@@ -121,7 +123,12 @@ FindLastBracket:
                     ' as in "2^-1" stays with it.
                     number2 = expression(i + 1)
                     For i2 = i + 2 To Len(expression) - 1
-                        If Not (expression(i2) <> "+" And expression(i2) <> "-" And expression(i2) <> "*" And expression(i2) <> "/" And expression(i2) <> "%") Then Exit For
+                        If expression(i2) = "E" AndAlso (expression(i2 + 1) = "-" OrElse expression(i2 + 1) = "+") Then
+                            number2 = number2 & "E" & expression(i2 + 1)
+                            i2 += 2
+                        End If
+                        ' A further "^" ends the operand, so powers are taken from the left.
+                        If Not (expression(i2) <> "+" And expression(i2) <> "-" And expression(i2) <> "*" And expression(i2) <> "/" And expression(i2) <> "%" And expression(i2) <> "^") Then Exit For
                         number2 = number2 + expression(i2)
                     Next i2
                     ' When a For loop runs out, its counter ends one past the last index (or at -1
@@ -129,7 +136,12 @@ FindLastBracket:
                     ' for the Remove below.
                     lastBracketIndex = i2
                     For i2 = i - 1 To 0 Step -1
-                        If Not (expression(i2) <> "+" And expression(i2) <> "-" And expression(i2) <> "*" And expression(i2) <> "/") Then Exit For
+                        If (expression(i2) = "-" OrElse expression(i2) = "+") AndAlso i2 <> 0 AndAlso expression(i2 - 1) = "E" Then
+                            number = "E" & expression(i2) & number
+                            i2 -= 2
+                        End If
+                        ' As in the "*" and "/" stage, a leading "-" is the base's sign: "(0-2)^2" is 4.
+                        If Not (expression(i2) <> "+" And expression(i2) <> "-" And expression(i2) <> "*" And expression(i2) <> "/") AndAlso Not (expression(i2) = "-" AndAlso (i2 = 0 OrElse Not Char.IsNumber(expression(i2 - 1)))) Then Exit For
                         number = expression(i2) & number
                     Next i2
                     lastDegIndex = i2
@@ -146,8 +158,8 @@ FindLastBracket:
                     For i2 = i + 2 To Len(expression) - 1
                         ' Number text like "1E-05" holds a "-" that is not an operator, so "E-" is
                         ' copied and stepped over on both sides; "2*1E-05" takes "1E-05" whole.
-                        If expression(i2) = "E" AndAlso expression(i2 + 1) = "-" Then
-                            number2 = number2 & "E-"
+                        If expression(i2) = "E" AndAlso (expression(i2 + 1) = "-" OrElse expression(i2 + 1) = "+") Then
+                            number2 = number2 & "E" & expression(i2 + 1)
                             i2 += 2
                         End If
                         If Not (expression(i2) <> "+" And expression(i2) <> "-" And expression(i2) <> "*" And expression(i2) <> "/") Then Exit For
@@ -155,8 +167,8 @@ FindLastBracket:
                     Next i2
                     lastBracketIndex = i2
                     For i2 = i - 1 To 0 Step -1
-                        If expression(i2) = "-" AndAlso i2 <> 0 AndAlso expression(i2 - 1) = "E" Then
-                            number = "E-" & number
+                        If (expression(i2) = "-" OrElse expression(i2) = "+") AndAlso i2 <> 0 AndAlso expression(i2 - 1) = "E" Then
+                            number = "E" & expression(i2) & number
                             i2 -= 2
                         End If
                         ' A "-" at the start or after another operator is this operand's sign and is taken
@@ -178,12 +190,12 @@ FindLastBracket:
             Do Until i > Len(expression) - 1
                 ' A "-" counts as subtraction only after a digit; elsewhere it is a sign, and
                 ' after "E" it belongs to an exponent.
-                If (expression(i) = "+") Or ((expression(i) = "-" And i > 0) AndAlso (expression(i - 1) <= "9" And expression(i - 1) >= "0")) Then
+                If (expression(i) = "+" AndAlso (i = 0 OrElse expression(i - 1) <> "E")) Or ((expression(i) = "-" And i > 0) AndAlso (expression(i - 1) <= "9" And expression(i - 1) >= "0")) Then
                     number = ""
                     number2 = expression(i + 1)
                     For i2 = i + 2 To Len(expression) - 1
-                        If expression(i2) = "E" AndAlso expression(i2 + 1) = "-" Then
-                            number2 = number2 & "E-"
+                        If expression(i2) = "E" AndAlso (expression(i2 + 1) = "-" OrElse expression(i2 + 1) = "+") Then
+                            number2 = number2 & "E" & expression(i2 + 1)
                             i2 += 2
                         End If
                         ' Only "+" and "-" remain at this stage, so the right operand stops only
@@ -193,8 +205,8 @@ FindLastBracket:
                     Next i2
                     lastBracketIndex = i2
                     For i2 = i - 1 To 0 Step -1
-                        If expression(i2) = "-" AndAlso i2 <> 0 AndAlso expression(i2 - 1) = "E" Then
-                            number = "E-" & number
+                        If (expression(i2) = "-" OrElse expression(i2) = "+") AndAlso i2 <> 0 AndAlso expression(i2 - 1) = "E" Then
+                            number = "E" & expression(i2) & number
                             i2 -= 2
                         End If
                         If Not (expression(i2) <> "+" And expression(i2) <> "-" And expression(i2) <> "*" And expression(i2) <> "/") AndAlso Not (expression(i2) = "-" AndAlso (i2 = 0 OrElse Not Char.IsNumber(expression(i2 - 1)))) Then Exit For
@@ -280,9 +292,9 @@ FindLastBracket:
             Case "sqrt"
                 Return Math.Sqrt(calculate(arguement))
             Case "fac"
-                ' This compares text, not numbers. For a whole-number argument the recursion
-                ' counts down to the text "0", which gives 1: fac(3) = 3*2*1*1 = 6.
-                If arguement <= "0" Then Return 1
+                ' For a whole-number argument the recursion counts down to 0, which gives 1:
+                ' fac(3) = 3*2*1*1 = 6, and fac(1-1) = 1.
+                If calculate(arguement) <= 0 Then Return 1
                 Return calculate(arguement) * callFunction("fac", calculate(arguement) - 1)
             Case "root"
                 ' "n,x" gives x^(1/n), e.g. root(3,8) = 2. Both parts go through Double.Parse, not

@@ -26,10 +26,15 @@ Public Class CalculatorTests
     <Fact>
     Public Sub ArithmeticKeepsPrecedenceImpliedProductsAndExponents()
         Assert.Equal(14.0, Evaluate("2(3+4)"))
+        Assert.Equal(6.0, Evaluate("(1+1)(2+1)"))
         Assert.Equal(3.0, Evaluate("7-2*3+8/4"))
         Assert.Equal(16.0, Evaluate("2^3*2"))
         Assert.Equal(15.0, Evaluate("((2+3)*(4-1))"))
         Assert.Equal(0.00002, Evaluate("1E-05*2"), 15)
+        Assert.Equal(0.0000000001, Evaluate("(1/100000)^2"), 15)
+        Assert.Equal(2.0E+15, Evaluate("10^15*2"))
+        Assert.Equal(999999999999999.0, Evaluate("10^15-1"))
+        Assert.Equal(64.0, Evaluate("2^3^2"))
     End Sub
 
     <Fact>
@@ -39,6 +44,7 @@ Public Class CalculatorTests
         Assert.Equal(-2.0, Evaluate("-5+3"))
         Assert.Equal(6.0, Evaluate("(1-3)*(1-4)"))
         Assert.Equal(6.0, Evaluate("-2*-3"))
+        Assert.Equal(4.0, Evaluate("(0-2)^2"))
     End Sub
 
     <Fact>
@@ -87,6 +93,10 @@ Public Class CalculatorTests
         constantStatus(0) = 0
         constant(0) = 7
         Assert.Equal(8.0, Evaluate("A+1"))
+        constantStatus(0) = 0
+        constantStatus(1) = 0
+        constant(1) = 2
+        Assert.Equal(28.0, Evaluate("AB(1+1)"))
     End Sub
 
     <Fact>
@@ -107,6 +117,9 @@ Public Class CalculatorTests
         Assert.Equal(0.0, result)
         result = 1
         Assert.Single(Answer(Sub() result = calculate("")))
+        Assert.Equal(0.0, result)
+        result = 1
+        Assert.Single(Answer(Sub() result = calculate("sqrt(4")))
         Assert.Equal(0.0, result)
     End Sub
 End Class
