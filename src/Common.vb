@@ -16,7 +16,7 @@ Module Common
     ''' flows into any enclosing expression.
     ''' </summary>
     Public Function calculate(ByVal expression As String) As Double
-        Dim i, lastDegIndex, lastBracketIndex, lastFuncIndex As Integer
+        Dim i, leftBracketIndex, lastBracketIndex, lastFuncIndex As Integer
         Dim number, number2 As String
         Dim bracketsOK As Boolean
         i = 0
@@ -104,7 +104,7 @@ FindLastBracket:
             bracketsOK = False
             For i = 0 To Len(expression) - 1
                 If expression(i) = "(" Then
-                    lastDegIndex = i
+                    leftBracketIndex = i
                 ElseIf expression(i) = ")" Then
                     lastBracketIndex = i
                     bracketsOK = True
@@ -112,7 +112,7 @@ FindLastBracket:
                 End If
             Next i
             If bracketsOK Then
-                expression = expression.Remove(lastDegIndex, lastBracketIndex - lastDegIndex + 1).Insert(lastDegIndex, calculate(Mid(expression, lastDegIndex + 2, lastBracketIndex - lastDegIndex - 1)))
+                expression = expression.Remove(leftBracketIndex, lastBracketIndex - leftBracketIndex + 1).Insert(leftBracketIndex, calculate(Mid(expression, leftBracketIndex + 2, lastBracketIndex - leftBracketIndex - 1)))
                 GoTo FindLastBracket
             End If
             i = 0
@@ -144,9 +144,9 @@ FindLastBracket:
                         If Not (expression(i2) <> "+" And expression(i2) <> "-" And expression(i2) <> "*" And expression(i2) <> "/") AndAlso Not (expression(i2) = "-" AndAlso (i2 = 0 OrElse Not Char.IsNumber(expression(i2 - 1)))) Then Exit For
                         number = expression(i2) & number
                     Next i2
-                    lastDegIndex = i2
+                    leftBracketIndex = i2
                     i = -1
-                    expression = expression.Remove(lastDegIndex + 1, lastBracketIndex - lastDegIndex - 1).Insert(lastDegIndex + 1, Math.Pow(Double.Parse(number), Double.Parse(number2)))
+                    expression = expression.Remove(leftBracketIndex + 1, lastBracketIndex - leftBracketIndex - 1).Insert(leftBracketIndex + 1, Math.Pow(Double.Parse(number), Double.Parse(number2)))
                 End If
                 i += 1
             Loop
@@ -176,11 +176,11 @@ FindLastBracket:
                         If Not (expression(i2) <> "+" And expression(i2) <> "-" And expression(i2) <> "*" And expression(i2) <> "/") AndAlso Not (expression(i2) = "-" AndAlso (i2 = 0 OrElse Not Char.IsNumber(expression(i2 - 1)))) Then Exit For
                         number = expression(i2) & number
                     Next i2
-                    lastDegIndex = i2
+                    leftBracketIndex = i2
                     If expression(i) = "*" Then
-                        expression = expression.Remove(lastDegIndex + 1, lastBracketIndex - lastDegIndex - 1).Insert(lastDegIndex + 1, Double.Parse(number) * Double.Parse(number2))
+                        expression = expression.Remove(leftBracketIndex + 1, lastBracketIndex - leftBracketIndex - 1).Insert(leftBracketIndex + 1, Double.Parse(number) * Double.Parse(number2))
                     Else
-                        expression = expression.Remove(lastDegIndex + 1, lastBracketIndex - lastDegIndex - 1).Insert(lastDegIndex + 1, Double.Parse(number) / Double.Parse(number2))
+                        expression = expression.Remove(leftBracketIndex + 1, lastBracketIndex - leftBracketIndex - 1).Insert(leftBracketIndex + 1, Double.Parse(number) / Double.Parse(number2))
                     End If
                     i = -1
                 End If
@@ -212,11 +212,11 @@ FindLastBracket:
                         If Not (expression(i2) <> "+" And expression(i2) <> "-" And expression(i2) <> "*" And expression(i2) <> "/") AndAlso Not (expression(i2) = "-" AndAlso (i2 = 0 OrElse Not Char.IsNumber(expression(i2 - 1)))) Then Exit For
                         number = expression(i2) & number
                     Next i2
-                    lastDegIndex = i2
+                    leftBracketIndex = i2
                     If expression(i) = "+" Then
-                        expression = expression.Remove(lastDegIndex + 1, lastBracketIndex - lastDegIndex - 1).Insert(lastDegIndex + 1, Double.Parse(number) + Double.Parse(number2))
+                        expression = expression.Remove(leftBracketIndex + 1, lastBracketIndex - leftBracketIndex - 1).Insert(leftBracketIndex + 1, Double.Parse(number) + Double.Parse(number2))
                     Else
-                        expression = expression.Remove(lastDegIndex + 1, lastBracketIndex - lastDegIndex - 1).Insert(lastDegIndex + 1, Double.Parse(number) - Double.Parse(number2))
+                        expression = expression.Remove(leftBracketIndex + 1, lastBracketIndex - leftBracketIndex - 1).Insert(leftBracketIndex + 1, Double.Parse(number) - Double.Parse(number2))
                     End If
                     i = -1
                 End If
