@@ -61,7 +61,7 @@ Module Common
             Do Until i > Len(expression) - 1
                 ' Stepping back rescans from the start of the inserted value.
                 If expression(i) >= "A" AndAlso expression(i) <= "Z" AndAlso expression(i) <> "E" Then
-                    expression = expression.Remove(i, 1).Insert(i, getVariantValue(expression(i)))
+                    expression = expression.Remove(i, 1).Insert(i, getVariableValue(expression(i)))
                     i -= 1
                 End If
                 i += 1
@@ -229,7 +229,7 @@ FindLastBracket:
         End Try
     End Function
 
-    Public Function getVariantValue(ByVal letter As Char) As String
+    Public Function getVariableValue(ByVal letter As Char) As String
         ' Dropping TopMost lets the InputBox appear above the main form.
         Main.TopMost = False
         Select Case constantStatus(Asc(letter) - Asc("A"))
