@@ -245,7 +245,6 @@ FindLastBracket:
     End Function
 
     Public Function callFunction(ByVal functionName As String, ByVal arguement As String) As String
-        Dim result As Object
         Select Case functionName
             Case "sin"
                 ' Degree mode converts the argument to radians, so sin(30) is about 0.5; the
@@ -299,8 +298,7 @@ FindLastBracket:
             Case "root"
                 ' "n,x" gives x^(1/n), e.g. root(3,8) = 2. Both parts go through Double.Parse, not
                 ' calculate, so each must already be plain number text.
-                result = Math.Pow(Double.Parse(Mid(arguement, 2 + arguement.IndexOf(","))), 1 / Double.Parse(Left(arguement, arguement.IndexOf(","))))
-                Return result
+                Return Math.Pow(Double.Parse(Mid(arguement, 2 + arguement.IndexOf(","))), 1 / Double.Parse(Left(arguement, arguement.IndexOf(","))))
             Case "log"
                 If arguement.IndexOf(",") = -1 Then
                     Return Math.Log10(calculate(arguement))
